@@ -170,7 +170,7 @@ Module BSCVB
         '通信速度
         Bps_ = 5
         'チャネルアドレスオープン
-        intRtn = bscopen(pintChn, CStr(b1(0)), CStr(b2(0)), Prot_, Mode_, Bps_)
+        intRtn = bscopen(pintChn, CStr(b1(0)), CStr(b2(0)), Mode_, Prot_, Bps_)
 
         If intRtn <> 0 Then
             'エラー時のメッセージ呼び出し
