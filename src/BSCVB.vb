@@ -66,7 +66,6 @@ Module BSCVB
         'Error Message
 
         Dim strMsg As String
-        Dim intTmp As Short
 
         strMsg = ""
 
