@@ -142,7 +142,7 @@ Module BSCVB
         'Open Function
 
         'ヘッダー部
-        Const Pf_TYPE As Short = &HE6&
+        Const Pf_TYPE As Short = &HE6
         'bsc_open関数とnec_open関数の戻り値
         Dim intRtn As Short
         '通信データ
@@ -160,10 +160,10 @@ Module BSCVB
         frmBscVB.DefInstance.lblStat.Refresh()
 
         'Bscヘッダー形式
-        b1(0) = 0&
+        b1(0) = 0
         ' CStr turns each zero byte into the one-character text "0", and that text is what bscopen
         ' receives as the two IDs.
-        b2(0) = 0&
+        b2(0) = 0
         Prot_ = Pf_TYPE
         Mode_ = 0
         '通信速度
